@@ -452,6 +452,7 @@ SetFont:
                 strFile = Dir()
             Loop
         End If
+        MsgBox(strErrors)
         Me.Show()
 
     End Sub
