@@ -116,7 +116,7 @@ Namespace Global.Autodesk.AutoCAD.Interop.Common
         ' Reads the linetype from the .lin file beside this assembly: a "*NAME,description" line
         ' and an "A,dash,gap,..." line. Throws when the name is not in it.
         Public Sub Load(ByVal Name As String, ByVal FileName As String)
-            Dim lines() As String = File.ReadAllLines(Path.Combine(Path.GetDirectoryName(GetType(AcadLineTypes).Assembly.Location), FileName))
+            Dim lines() As String = File.ReadAllLines(Path.Combine(Path.GetDirectoryName(New Uri(GetType(AcadLineTypes).Assembly.CodeBase).LocalPath), FileName))
             Dim i As Integer = Array.FindIndex(lines, Function(line) line.StartsWith("*" & Name & ",", StringComparison.OrdinalIgnoreCase))
             If i < 0 Then Throw New ArgumentException("Linetype " & Name & " is not in " & FileName)
             Dim head() As String = lines(i).Substring(1).Split({","c}, 2)
