@@ -120,15 +120,11 @@ Namespace Global.Autodesk.AutoCAD.Interop.Common
             Dim i As Integer = Array.FindIndex(lines, Function(line) line.StartsWith("*" & Name & ",", StringComparison.OrdinalIgnoreCase))
             If i < 0 Then Throw New ArgumentException("Linetype " & Name & " is not in " & FileName)
             Dim head() As String = lines(i).Substring(1).Split({","c}, 2)
-            Dim dashes() As String = lines(i + 1).Split(","c)
+            Dim dashes() As Double = lines(i + 1).Split(","c).Skip(1).Select(Function(d) Double.Parse(d, CultureInfo.InvariantCulture)).ToArray()
             Dim record As AcadObject = Add(head(0))
-            Dim length As Double = 0
-            For d As Integer = 1 To dashes.Length - 1
-                length += Math.Abs(Double.Parse(dashes(d), CultureInfo.InvariantCulture))
-            Next
-            record.Add(3, head(1)) : record.Add(72, 65) : record.Add(73, dashes.Length - 1) : record.Add(40, length)
-            For d As Integer = 1 To dashes.Length - 1
-                record.Add(49, Double.Parse(dashes(d), CultureInfo.InvariantCulture)) : record.Add(74, 0)
+            record.Add(3, head(1)) : record.Add(72, 65) : record.Add(73, dashes.Length) : record.Add(40, dashes.Sum(Function(d) Math.Abs(d)))
+            For Each dash As Double In dashes
+                record.Add(49, dash) : record.Add(74, 0)
             Next
         End Sub
     End Class
