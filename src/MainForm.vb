@@ -33,7 +33,7 @@ Public Class MainForm
         Get
             ' Documents.Open makes the opened drawing active, so this refers to the file just
             ' opened.
-            Return Me.AcadApp.DocumentManager.MdiActiveDocument.AcadDocument
+            Return Me.AcadApp.ActiveDocument
         End Get
     End Property
 

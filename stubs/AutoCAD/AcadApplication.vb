@@ -14,20 +14,19 @@ Namespace Global.Autodesk.AutoCAD.Interop
         Public Property Visible As Boolean
         Public ReadOnly Property Documents As New AcadDocuments
 
-        ' The managed document manager is served by the same object as Documents.
-        Public ReadOnly Property DocumentManager As AcadDocuments
+        Public ReadOnly Property ActiveDocument As AcadDocument
             Get
-                Return Documents
+                Return Documents.ActiveDocument
             End Get
         End Property
     End Class
 
     Public Class AcadDocuments
-        Public Property MdiActiveDocument As AcadDocument
+        Friend ActiveDocument As AcadDocument
 
         Public Function Open(ByVal Name As String, ByVal [ReadOnly] As Boolean) As AcadDocument
-            MdiActiveDocument = New AcadDocument(Me, Name)
-            Return MdiActiveDocument
+            ActiveDocument = New AcadDocument(Me, Name)
+            Return ActiveDocument
         End Function
     End Class
 
@@ -95,13 +94,6 @@ Namespace Global.Autodesk.AutoCAD.Interop
             End Get
         End Property
 
-        ' The drawing's own document, as the managed document manager hands it on.
-        Public ReadOnly Property AcadDocument As AcadDocument
-            Get
-                Return Me
-            End Get
-        End Property
-
         ' Header variables are numbers here, written with group code 40.
         Public Sub SetVariable(ByVal Name As String, ByVal Value As Object)
             Variables(Name.ToUpperInvariant()) = Value
@@ -152,7 +144,7 @@ Namespace Global.Autodesk.AutoCAD.Interop
 
         Public Sub Close(ByVal SaveChanges As Boolean)
             If SaveChanges Then SaveAs(FullName, AcSaveAsType.ac2010_dwg)
-            If Owner.MdiActiveDocument Is Me Then Owner.MdiActiveDocument = Nothing
+            If Owner.ActiveDocument Is Me Then Owner.ActiveDocument = Nothing
         End Sub
     End Class
 End Namespace
