@@ -418,7 +418,8 @@ SetFont:
             Exit Sub
         End If
 
-        ' The form stays hidden while AutoCAD works and is shown again on every exit path.
+        ' The form stays hidden while AutoCAD works and is shown again on every exit path; a started
+        ' AutoCAD is quit first.
         Me.Hide()
         StartAutoCADSession()
         If AcadApp Is Nothing Then
@@ -438,6 +439,7 @@ SetFont:
             'Is Folder Present
             If Dir(lblsfolder.Text, vbDirectory) = "" Then
                 MsgBox("Invalid Source Folder Selected!", , "DXFtoDWG Batch Error")
+                AcadApp.Quit()
                 Me.Show()
                 Exit Sub
             End If
@@ -452,6 +454,7 @@ SetFont:
                 strFile = Dir()
             Loop
         End If
+        AcadApp.Quit()
         MsgBox(strErrors)
         Me.Show()
 

@@ -119,6 +119,7 @@ Public Class MainFormTests
         Assert.NotNull(Find("a.dwg", "9=$DIMSCALE", "40=10"))
         Assert.NotNull(Find("a.dwg", "9=$LTSCALE", "40=50"))
         Assert.Contains("Saved File as [" & Path.Combine(Work, "a.dwg") & "]", Assert.Single(Shown))
+        Assert.Equal(0, Autodesk.AutoCAD.Interop.AcadApplication.Sessions)
     End Sub
 
     <Fact>
@@ -153,6 +154,7 @@ Public Class MainFormTests
         Window.lblsfolder.Text = Path.Combine(Work, "none")
         Window.butConvert.PerformClick()
         Assert.Equal({"You Must Have at Least 1 PDMSLayerMap File!", "Invalid Source Folder Selected!"}, Shown)
+        Assert.Equal(0, Autodesk.AutoCAD.Interop.AcadApplication.Sessions)
     End Sub
 
     <Fact>

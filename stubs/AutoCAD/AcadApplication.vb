@@ -14,11 +14,22 @@ Namespace Global.Autodesk.AutoCAD.Interop
         Public Property Visible As Boolean
         Public ReadOnly Property Documents As New AcadDocuments
 
+        ' The sessions started and not yet quit, as the process list would show them.
+        Public Shared Property Sessions As Integer
+
+        Public Sub New()
+            Sessions += 1
+        End Sub
+
         Public ReadOnly Property ActiveDocument As AcadDocument
             Get
                 Return Documents.ActiveDocument
             End Get
         End Property
+
+        Public Sub Quit()
+            Sessions -= 1
+        End Sub
     End Class
 
     Public Class AcadDocuments
