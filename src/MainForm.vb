@@ -433,7 +433,14 @@ SetFont:
         sFolder = lblsfolder.Text & "\"
         If CDwg.Checked Then
             'Single Drawing
-            AcadApp.Documents.Open(lblFileName.Text, True)
+            Try
+                AcadApp.Documents.Open(lblFileName.Text, True)
+            Catch ex As Exception
+                MsgBox("Unable to Open File '" & lblFileName.Text & "'!", , "DXFtoDWG Error")
+                AcadApp.Quit()
+                Me.Show()
+                Exit Sub
+            End Try
             DoDrawing(strErrors, "")
         Else
             'Is Folder Present

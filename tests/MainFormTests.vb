@@ -145,7 +145,7 @@ Public Class MainFormTests
     End Sub
 
     <Fact>
-    Public Sub ConvertNeedsAMappingFileAndAnExistingFolder()
+    Public Sub ConvertNeedsAMappingFileAndAnExistingFolderOrFile()
         Start()
         ConvertFolder()
         WriteMap("map.txt", "PIPE P-PIPE 1 CONTINUOUS")
@@ -153,7 +153,10 @@ Public Class MainFormTests
         Window.lstMappingFiles.SelectedIndex = 0
         Window.lblsfolder.Text = Path.Combine(Work, "none")
         Window.butConvert.PerformClick()
-        Assert.Equal({"You Must Have at Least 1 PDMSLayerMap File!", "Invalid Source Folder Selected!"}, Shown)
+        Window.CDwg.PerformClick()
+        Window.butConvert.PerformClick()
+        Assert.Equal({"You Must Have at Least 1 PDMSLayerMap File!", "Invalid Source Folder Selected!", "Unable to Open File '???'!"}, Shown)
+        Assert.True(Window.Visible)
         Assert.Equal(0, Autodesk.AutoCAD.Interop.AcadApplication.Sessions)
     End Sub
 
