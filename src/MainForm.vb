@@ -241,8 +241,8 @@ KeepReading:
         For i As Short = 1 To iMax
             vSplit = Me.colNHWLPDMSLayers(i)
             sName = vSplit(1)
-            iColor = CShort(vSplit(2))
-            ' A colour outside 0 to 255 is logged and replaced by 3.
+            If IsNumeric(vSplit(2)) Then iColor = CShort(vSplit(2)) Else iColor = -1
+            ' A colour that is not a number, or is outside 0 to 255, is logged and replaced by 3.
             If iColor < 0 Or iColor > 255 Then
                 sErrors = sErrors & "Layer """ & sName & """ Has Bad Color Number (" & vSplit(2) & ")!" & vbCrLf
                 iColor = 3

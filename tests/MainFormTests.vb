@@ -162,7 +162,7 @@ Public Class MainFormTests
 
     <Fact>
     Public Sub LayerRulesWithoutAPlotScale()
-        WriteMap("map.txt", "STEEL S-STEEL 300 NOSUCH")
+        WriteMap("map.txt", "STEEL S-STEEL 300 NOSUCH", "PIPE P-PIPE RED CONTINUOUS")
         WriteDxf("a.dxf", "0|LWPOLYLINE|8|STEEL|43|5|10|1|20|1|10|2|20|2", "0|POLYLINE|8|STEEL|40|2|41|2|0|VERTEX|8|STEEL|10|1|20|1|40|2|41|2|0|SEQEND|8|STEEL", "0|LINE|8|MISC|10|1|20|2", "0|LINE|8|MISC")
         Start()
         ConvertFolder()
@@ -174,6 +174,7 @@ Public Class MainFormTests
         Assert.NotNull(Find("a.dwg", "9=$DIMSCALE", "40=1"))
         Dim log As String = Assert.Single(Shown)
         Assert.Contains("Layer ""S-STEEL"" Has Bad Color Number (300)!", log)
+        Assert.Contains("Layer ""P-PIPE"" Has Bad Color Number (RED)!", log)
         Assert.Contains("Found 2 Entities on Unkown PDMS Layer ""MISC""", log)
     End Sub
 End Class
