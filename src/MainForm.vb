@@ -174,7 +174,7 @@ KeepReading:
         Dim sFile, sMsg, sText As String
         Dim dPresetSize, dNewSize As Double
         If sLog <> "" Then sLog = sLog & vbCr & vbCr
-        sLog = sLog & "Converting File: [" & ThisDrawing.Name & "] on " & Format(Now, "dd/MM/yyyy") & " at " & Format(Now, "hh:mm:ss")
+        sLog = sLog & "Converting File: [" & ThisDrawing.Name & "] on " & Format(Now, "dd/MM/yyyy") & " at " & Format(Now, "HH:mm:ss")
         'Create the Mapped Layers
         sMsg = CreateLayers(True)
         If sMsg <> "" Then sLog = sLog & vbCr & "Layer Creation Errors as Follows:" & vbCrLf & sMsg
