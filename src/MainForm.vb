@@ -83,7 +83,7 @@ Public Class MainForm
     '* Description: Resets and fills Mapping Collection
     '*************************************
     Private Function LoadMap() As Boolean
-        Dim sFile As String = ""
+        Dim sErrors As String = ""
         If lstMappingFiles.SelectedIndex = -1 Then Return False
         colNHWLPDMSLayers.Clear()
         Dim sFullName As String = "c:\NHWLDATA\ACAD\PDMS Mapping Files\" & lstMappingFiles.Text
@@ -116,7 +116,7 @@ Public Class MainForm
                 ' and linetype. Extra fields are kept but never read. A blank line splits to one
                 ' empty element and is reported here.
                 If UBound(vArray) < 3 Then
-                    sFile = sFile & vbTab & "Invalid Number of Elements on Line No. " & InCount & vbCrLf
+                    sErrors = sErrors & vbTab & "Invalid Number of Elements on Line No. " & InCount & vbCrLf
                     GoTo KeepReading
                 Else
                     Try
@@ -125,7 +125,7 @@ Public Class MainForm
                         ' Add throws.
                         colNHWLPDMSLayers.Add(vArray, vArray(0))
                     Catch
-                        sFile = sFile & vbTab & "You Can Only List a PDMS Layer[" & vArray(0) & "] One Time. Duplicate Found Line No. " & InCount & vbCrLf
+                        sErrors = sErrors & vbTab & "You Can Only List a PDMS Layer[" & vArray(0) & "] One Time. Duplicate Found Line No. " & InCount & vbCrLf
                     End Try
                 End If
             End If
@@ -134,8 +134,8 @@ KeepReading:
         Loop
         FileClose(1)
         ' Any bad or duplicate line rejects the whole map, and the conversion does not start.
-        If sFile <> "" Then
-            MsgBox("Errors Reading PDMS Layer Mapping File [" & sFullName & "] as Follows:" & vbCrLf & sFile)
+        If sErrors <> "" Then
+            MsgBox("Errors Reading PDMS Layer Mapping File [" & sFullName & "] as Follows:" & vbCrLf & sErrors)
             Return False
         End If
         Return True
