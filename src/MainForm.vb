@@ -283,7 +283,7 @@ KeepReading:
         Dim sLayer As String
         Dim oSS As AcadSelectionSet
         Dim oEntity As AcadEntity
-        Dim iLayout As Short
+        Dim iLay As Short
         Dim vLayer, vItem As Object
         Dim colLay As New Collection
         Dim bMatch As Boolean
@@ -310,9 +310,9 @@ KeepReading:
                 bMatch = False
                 'PDMS Layer not in Mapping Collection, but that OK, it may be an x Ref
                 'just change it to the PDMS Layer Name
-                For iLayout = 1 To colLay.Count
+                For iLay = 1 To colLay.Count
                     'See if the PDMS twin is in Collection
-                    vItem = colLay(iLayout)
+                    vItem = colLay(iLay)
                     'See if PDMS Twin is Present
                     If sLayer = vItem(0) Then
                         'Inrement the count by 1 because you only need to alter entity once
@@ -323,7 +323,7 @@ KeepReading:
                         bMatch = True
                         Exit For
                     End If
-                Next iLayout
+                Next iLay
                 If bMatch = False Then
                     'Item is not in collection, so create it
                     vItem = New Object(1) {}
@@ -358,7 +358,7 @@ KeepReading:
 
         'Now If ColLay has Entries Report and Delete Them
         If colLay.Count > 0 Then
-            For iLayout = 1 To colLay.Count
+            For iLay = 1 To colLay.Count
                 ' Always takes the first item and removes it. The For bound is fixed at the start,
                 ' so the loop drains the whole collection.
                 vItem = colLay.Item(1)
