@@ -236,9 +236,8 @@ KeepReading:
         Dim vSplit() As String
         Dim iColor As Short
         Dim sErrors As String = ""
-        Dim iMax As Short = Me.colNHWLPDMSLayers.Count
 
-        For i As Short = 1 To iMax
+        For i As Short = 1 To Me.colNHWLPDMSLayers.Count
             vSplit = Me.colNHWLPDMSLayers(i)
             sName = vSplit(1)
             If IsNumeric(vSplit(2)) Then iColor = CShort(vSplit(2)) Else iColor = -1
