@@ -406,7 +406,7 @@ SetFont:
 
 
     Private Sub butConvert_Click(sender As System.Object, e As System.EventArgs) Handles butConvert.Click
-        Dim sFolder, sBase As String
+        Dim sFolder As String
         Dim strErrors As String = ""
         Dim strFile As String
         'See if a mapping file selected
@@ -450,7 +450,6 @@ SetFont:
                 Exit Sub
             End If
             'Folder Selection
-            sBase = ""
             strFile = Dir(sFolder & "*.dxf")
             Do Until strFile = vbNullString
                 ' Dir() continues the listing from the last Dir call with a pattern, so no other
