@@ -16,7 +16,7 @@ Public Class MainForm
         Try
             ' Starts a hidden AutoCAD instance. On failure AcadApp is Nothing, which the caller
             ' checks.
-            AcadApp = CreateObject("AutoCAD.Application") : AcadApp.Visible = 0
+            AcadApp = CreateObject("AutoCAD.Application") : AcadApp.Visible = False
         Catch ex As Exception
             AcadApp = Nothing
         End Try
